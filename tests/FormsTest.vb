@@ -1,0 +1,49 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+'Each test starts from a clean registry and new forms; message boxes are answered and their texts kept
+Public MustInherit Class FormsTest
+    Implements IDisposable
+
+    Protected ReadOnly messages As New List(Of String)
+    Private WithEvents answerer As New Timer With {.Interval = 100, .Enabled = True}
+
+    Public Sub New()
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\Champollion", False)
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\Obvevik", False)
+    End Sub
+
+    Private Sub answerer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles answerer.Tick
+        For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType.Name = "MessageBoxForm").ToList
+            messages.Add(box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
+            box.Close()
+        Next
+    End Sub
+
+    'Runs action from the message loop of the modal window that the next call opens
+    Protected Sub WhenShown(ByVal action As Action)
+        Dim once As New Timer With {.Interval = 300}
+        AddHandler once.Tick, Sub()
+                                  once.Dispose()
+                                  action()
+                              End Sub
+        once.Start()
+    End Sub
+
+    'Lets the forms' timers and background work run until done is true
+    Protected Sub WaitFor(ByVal done As Func(Of Boolean))
+        Dim limit As Date = Date.Now.AddSeconds(60)
+        While Not done() And Date.Now < limit
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Assert.True(done(), "timed out")
+    End Sub
+
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
+        answerer.Dispose()
+        My.Forms.frmUserRegistration = Nothing
+        My.Forms.frmSplashInfo = Nothing
+        My.Forms.frmInstall = Nothing
+        My.Forms.frmMain = Nothing
+    End Sub
+End Class
