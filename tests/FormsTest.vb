@@ -19,6 +19,15 @@ Public MustInherit Class FormsTest
         Next
     End Sub
 
+    'A request laid out as btnRequestByMail_Click builds it, stored as user1
+    Protected Function StoreRequest() As String
+        Dim userinfo As String = frmUserRegistration.StringRefill("Dupont", 100) & "F" & frmUserRegistration.StringRefill("marie@example.org", 100) _
+            & "202612151200000000" & "W" & frmUserRegistration.StringRefill("Marie", 100) & frmMain.lastVersion
+        Dim crypted As String = frmMain.ToBase32String(frmMain.EncryptStringToBytes(userinfo, frmMain.hexkey3, frmMain.hexkey4), True)
+        Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\Software\Champollion", "user1", crypted)
+        Return crypted
+    End Function
+
     'Runs action from the message loop of the modal window that the next call opens
     Protected Sub WhenShown(ByVal action As Action)
         Dim once As New Timer With {.Interval = 300}
@@ -37,6 +46,11 @@ Public MustInherit Class FormsTest
             Threading.Thread.Sleep(20)
         End While
         Assert.True(done(), "timed out")
+    End Sub
+
+    Protected Sub OpenRegistration()
+        frmMain.Show()
+        frmMain.btnRegistration.PerformClick()
     End Sub
 
     Public Overridable Sub Dispose() Implements IDisposable.Dispose

@@ -1,15 +1,6 @@
 Public Class LicenceTests
     Inherits FormsTest
 
-    'A request laid out as btnRequestByMail_Click builds it, stored as user1
-    Private Function StoreRequest() As String
-        Dim userinfo As String = frmUserRegistration.StringRefill("Dupont", 100) & "F" & frmUserRegistration.StringRefill("marie@example.org", 100) _
-            & "202612151200000000" & "W" & frmUserRegistration.StringRefill("Marie", 100) & frmMain.lastVersion
-        Dim crypted As String = frmMain.ToBase32String(frmMain.EncryptStringToBytes(userinfo, frmMain.hexkey3, frmMain.hexkey4), True)
-        Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\Software\Champollion", "user1", crypted)
-        Return crypted
-    End Function
-
     <Fact>
     Public Sub ReadsBackARequest()
         Dim licence As frmMain.LicenceInfo_V2015 = frmMain.LicenceRead_V2015(StoreRequest())
