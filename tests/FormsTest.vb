@@ -8,8 +8,9 @@ Public MustInherit Class FormsTest
     Private WithEvents answerer As New Timer With {.Interval = 100, .Enabled = True}
 
     Public Sub New()
-        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\Champollion", False)
-        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\Obvevik", False)
+        Dim user As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Default)
+        user.DeleteSubKeyTree("Software\Champollion", False)
+        user.DeleteSubKeyTree("Software\Obvevik", False)
     End Sub
 
     Private Sub answerer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles answerer.Tick

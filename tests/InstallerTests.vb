@@ -1,0 +1,101 @@
+Public Class InstallerTests
+    Inherits FormsTest
+
+    Private ReadOnly temp As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "obvevik-" & Guid.NewGuid.ToString)).FullName
+    Private ReadOnly beside As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "package")
+    Private ReadOnly target As String = IO.Path.Combine(temp, "Champollion")
+    Private ftpServer As Process
+
+    'A package with the files that installScheme lists, the stand-in as the program
+    Private Sub MakePackage(ByVal root As String, ByVal content As String)
+        Dim folder As String = IO.Directory.CreateDirectory(root).FullName
+        For Each name As String In GetType(frmInstall).GetField("installScheme", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frmInstall)
+            If name.StartsWith("<") Then
+                folder = IO.Directory.CreateDirectory(IO.Path.Combine(root, name.Trim("<"c, ">"c))).FullName
+            ElseIf name = "Champollion 2.0.exe" Then
+                IO.File.Copy(IO.Path.Combine(My.Application.Info.DirectoryPath, name), IO.Path.Combine(folder, name))
+            Else
+                IO.File.WriteAllText(IO.Path.Combine(folder, name), content & name)
+            End If
+        Next
+    End Sub
+
+    'The installer's FTP host: Debian's pyftpdlib, anonymous and read-only
+    Private Sub StartFtpServer()
+        MakePackage(IO.Path.Combine(temp, "ftp", "www", "package"), "ftp ")
+        ftpServer = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p 21 -d " & IO.Path.Combine(temp, "ftp")) With {.UseShellExecute = False})
+        WaitFor(Function()
+                    Try
+                        Using New Net.Sockets.TcpClient("127.0.0.1", 21)
+                        End Using
+                        Return True
+                    Catch
+                        Return False
+                    End Try
+                End Function)
+    End Sub
+
+    Private Sub Install()
+        frmMain.Show()
+        WhenShown(Sub()
+                      frmInstall.lblPath.Text = target
+                      frmInstall.btnInstall.PerformClick()
+                  End Sub)
+        frmMain.btnInstall.PerformClick()
+        Assert.True(frmInstall.installSuccess)
+    End Sub
+
+    'Every file of the package is in the install folder, the program ran and its shortcut names it
+    Private Sub AssertInstalled(ByVal package As String)
+        For Each file As String In IO.Directory.GetFiles(package, "*", IO.SearchOption.AllDirectories)
+            Assert.Equal(IO.File.ReadAllBytes(file), IO.File.ReadAllBytes(target & file.Substring(package.Length)))
+        Next
+        Assert.Equal(target, Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\Champollion", "appPath", ""))
+        Assert.Contains("TargetPath=" & target & "\Champollion 2.0.exe", IO.File.ReadAllText(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), "Champollion 2.0.lnk")))
+    End Sub
+
+    <Fact>
+    Public Sub InstallsThePackageBesideTheProgram()
+        MakePackage(beside, "")
+        Install()
+        AssertInstalled(beside)
+    End Sub
+
+    <Fact>
+    Public Sub DownloadsThePackageByFtp()
+        StartFtpServer()
+        Install()
+        AssertInstalled(IO.Path.Combine(temp, "ftp", "www", "package"))
+        Assert.False(frmInstall.pgbDownLoadFile.Visible Or frmInstall.pgbFilesCount.Visible Or frmInstall.lblDownloadStatus.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub IncompletePackageFallsBackToFtp()
+        MakePackage(beside, "")
+        IO.File.Delete(IO.Path.Combine(beside, "Resources", "FR-0000.pdf"))
+        StartFtpServer()
+        Install()
+        AssertInstalled(IO.Path.Combine(temp, "ftp", "www", "package"))
+    End Sub
+
+    <Fact>
+    Public Sub PathChangeMakesTheShownFolder()
+        frmMain.Show()
+        WhenShown(Sub()
+                      frmInstall.lblPath.Text = target
+                      WhenShown(Sub() Application.OpenForms.Cast(Of Form).Last().Close())
+                      frmInstall.btnPathChange.PerformClick()
+                      frmInstall.Close()
+                  End Sub)
+        frmMain.btnInstall.PerformClick()
+        Assert.True(IO.Directory.Exists(target))
+        Assert.Equal(target, frmInstall.lblPath.Text)
+    End Sub
+
+    Public Overrides Sub Dispose()
+        If ftpServer IsNot Nothing Then ftpServer.Kill()
+        If IO.Directory.Exists(beside) Then IO.Directory.Delete(beside, True)
+        IO.Directory.Delete(temp, True)
+        MyBase.Dispose()
+    End Sub
+End Class
