@@ -5,6 +5,7 @@ Public MustInherit Class FormsTest
     Implements IDisposable
 
     Protected ReadOnly messages As New List(Of String)
+    Private ReadOnly servers As New List(Of Process)
     Private WithEvents answerer As New Timer With {.Interval = 100, .Enabled = True}
 
     Public Sub New()
@@ -49,6 +50,20 @@ Public MustInherit Class FormsTest
         Assert.True(done(), "timed out")
     End Sub
 
+    'Starts a server of this machine and waits until it takes connections on port
+    Protected Sub StartServer(ByVal fileName As String, ByVal arguments As String, ByVal port As Integer)
+        servers.Add(Process.Start(New ProcessStartInfo(fileName, arguments) With {.UseShellExecute = False}))
+        WaitFor(Function()
+                    Try
+                        Using New Net.Sockets.TcpClient("127.0.0.1", port)
+                        End Using
+                        Return True
+                    Catch
+                        Return False
+                    End Try
+                End Function)
+    End Sub
+
     Protected Sub OpenRegistration()
         frmMain.Show()
         frmMain.btnRegistration.PerformClick()
@@ -56,6 +71,10 @@ Public MustInherit Class FormsTest
 
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
         answerer.Dispose()
+        For Each server As Process In servers
+            server.Kill()
+            server.WaitForExit()
+        Next
         My.Forms.frmUserRegistration = Nothing
         My.Forms.frmSplashInfo = Nothing
         My.Forms.frmInstall = Nothing

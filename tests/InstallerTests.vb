@@ -4,7 +4,6 @@ Public Class InstallerTests
     Private ReadOnly temp As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "obvevik-" & Guid.NewGuid.ToString)).FullName
     Private ReadOnly beside As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "package")
     Private ReadOnly target As String = IO.Path.Combine(temp, "Champollion")
-    Private ftpServer As Process
 
     'A package with the files that installScheme lists, the stand-in as the program
     Private Sub MakePackage(ByVal root As String, ByVal content As String)
@@ -23,16 +22,7 @@ Public Class InstallerTests
     'The installer's FTP host: Debian's pyftpdlib, anonymous and read-only
     Private Sub StartFtpServer()
         MakePackage(IO.Path.Combine(temp, "ftp", "www", "package"), "ftp ")
-        ftpServer = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p 21 -d " & IO.Path.Combine(temp, "ftp")) With {.UseShellExecute = False})
-        WaitFor(Function()
-                    Try
-                        Using New Net.Sockets.TcpClient("127.0.0.1", 21)
-                        End Using
-                        Return True
-                    Catch
-                        Return False
-                    End Try
-                End Function)
+        StartServer("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p 21 -d " & IO.Path.Combine(temp, "ftp"), 21)
     End Sub
 
     Private Sub Install()
@@ -93,9 +83,8 @@ Public Class InstallerTests
     End Sub
 
     Public Overrides Sub Dispose()
-        If ftpServer IsNot Nothing Then ftpServer.Kill()
+        MyBase.Dispose()
         If IO.Directory.Exists(beside) Then IO.Directory.Delete(beside, True)
         IO.Directory.Delete(temp, True)
-        MyBase.Dispose()
     End Sub
 End Class
