@@ -41,38 +41,9 @@ Public Class frmMain
     Public cBase32Alphabet As String = "Z123456789ABCDEFGHIJKLMNPQRSTUVWXY0"
     Public cBase32Pad As String = "Y"
 
+    'frmInstall's own decoding and decryption serve here too: its alphabet and pad are these
     Public Function FromBase32String(ByVal Data As String) As Byte()
-        Dim results As New List(Of Byte)
-        Dim dataList As New List(Of Long)
-
-        Data = Data.TrimEnd(cBase32Pad)
-
-        Dim i As Integer = 0
-        Do While (i < Data.Length)
-            Dim dataValue As Long = 0
-            Dim dataBit As Integer = 0
-            Do While ((i < Data.Length) And dataBit < 8)
-                dataValue = dataValue << 5
-                dataValue = dataValue Or cBase32Alphabet.IndexOf(Data(i))
-                i += 1
-                dataBit += 1
-            Loop
-
-            dataValue = dataValue << (5 * (8 - dataBit))
-            dataList.Add(dataValue)
-        Loop
-
-        For Each dataValue As Long In dataList
-            For j As Integer = 0 To 4
-                results.Add(dataValue >> ((4 - j) * 8) And &HFFL)
-            Next
-        Next
-
-        Dim realBytes As Integer = Math.Floor(Data.Length * 5 / 8)
-        Dim RemovedBytes As Integer = results.Count - realBytes
-        results.RemoveRange(results.Count - RemovedBytes, RemovedBytes)
-
-        Return results.ToArray
+        Return frmInstall.FromBase32String(Data)
     End Function
 
     'Inverse of FromBase32String: 5 bytes give 8 characters, the last group padded when pad is set
@@ -97,28 +68,7 @@ Public Class frmMain
     End Function
 
     Public Function DecryptStringFromBytes(ByVal cipherText() As Byte, ByVal Key() As Byte, ByVal IV() As Byte) As String
-
-        Try
-            Dim feff As String = Nothing
-            Using rijAlg As Security.Cryptography.Rijndael = Security.Cryptography.Rijndael.Create()
-                rijAlg.Key = Key
-                rijAlg.IV = IV
-
-                Dim decryptor As Security.Cryptography.ICryptoTransform = rijAlg.CreateDecryptor(rijAlg.Key, rijAlg.IV)
-
-                Using msDecrypt As New IO.MemoryStream(cipherText)
-                    Using csDecrypt As New Security.Cryptography.CryptoStream(msDecrypt, decryptor, Security.Cryptography.CryptoStreamMode.Read)
-                        Using srDecrypt As New IO.StreamReader(csDecrypt)
-                            feff = srDecrypt.ReadToEnd()
-                        End Using
-                    End Using
-                End Using
-
-            End Using
-            Return feff
-        Catch
-            Return ""
-        End Try
+        Return frmInstall.DecryptStringFromBytes(cipherText, Key, IV)
     End Function
 
     'Inverse of DecryptStringFromBytes
