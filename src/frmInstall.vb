@@ -246,7 +246,8 @@ Public Class frmInstall
                 Else
                     Try
                         AssumePathExists(displayDestination)
-                        FtpDownload(destinationPath & "/" & filename, displayDestination & "\" & filename)
+                        Dim download As FtpDownloadStatus = FtpDownload(destinationPath & "/" & filename, displayDestination & "\" & filename)
+                        If download.status = FtpStatusCode.NeedLoginAccount Then Throw New WebException(download.messages.Last)
                     Catch ex As Exception
                         MsgBox("Erreur pendant l'installation:" & vbCrLf & ex.Message & vbCrLf _
                                & "Veuillez contacter le service technique:" & vbCrLf & "support@installer-host.example", MsgBoxStyle.Critical, "Erreur interne")
@@ -312,13 +313,14 @@ Public Class frmInstall
 
     Private Function FtpDownload(fullUrl As String, destFile As String, Optional doNotNotify As Boolean = False) As FtpDownloadStatus
         Dim status As New FtpDownloadStatus()
+        Dim ftpResponse As FtpWebResponse = Nothing
         Try
 
             My.Application.DoEvents()
             Dim inFtp As FtpWebRequest = WebRequest.Create(fullUrl)
             inFtp.Method = "RETR"
             inFtp.Credentials = New NetworkCredential(StringDecode(My.Resources.cryptedFTPLog, hexkey3, hexkey4), StringDecode(My.Resources.cryptedFTPPass, hexkey3, hexkey4))
-            Dim ftpResponse As FtpWebResponse = inFtp.GetResponse
+            ftpResponse = inFtp.GetResponse
             Dim responseStream As Stream = ftpResponse.GetResponseStream
             Dim totalLength As Integer
             Try
@@ -354,7 +356,7 @@ Public Class frmInstall
                     If Not doNotNotify Then
                         If totalLength > 0 Then
                             'Report proportion of totalLength downloaded
-                            downloadPercent = 100 * totalBytes / (totalLength + (1023))
+                            downloadPercent = 100L * totalBytes / (totalLength + (1023))
                             downLoadStatus = String.Format(destFile & vbCrLf _
                                                            & "{0:### ##0} ko téléchargés sur {1:### ##0} - {2}% effectués", totalBytes >> 10, totalLength >> 10, downloadPercent)
                             downloadMustRefresh = True
@@ -367,8 +369,9 @@ Public Class frmInstall
                     End If
                     My.Application.DoEvents()
                     fileStream.Write(readBuffer, 0, bytesRead)
-                Loop
+                Loop Until bytesRead = 0
             Catch ex As Exception
+                status.status = FtpStatusCode.NeedLoginAccount
                 status.messages.Add(ex.Message)
             End Try
 
@@ -378,6 +381,7 @@ Public Class frmInstall
             Console.WriteLine("Download length {0}", totalBytes)
 
             ftpResponse.Close()
+            If status.status = FtpStatusCode.NeedLoginAccount Then Return status
             If System.IO.File.Exists(destFile) Then Kill(destFile)
             System.IO.File.Copy(destFile & ".tmp", destFile)
             My.Application.DoEvents()
@@ -386,6 +390,7 @@ Public Class frmInstall
         Catch ex As Exception
             status.status = FtpStatusCode.NeedLoginAccount
             status.messages.Add(ex.Message)
+            If ftpResponse IsNot Nothing Then ftpResponse.Close()
         End Try
         Return status
     End Function

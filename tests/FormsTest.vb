@@ -1,6 +1,6 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-'Each test starts from a clean registry and new forms; message boxes are answered and their texts kept
+'Each test starts from a clean registry and new forms; message boxes are answered and their texts kept and written out
 Public MustInherit Class FormsTest
     Implements IDisposable
 
@@ -17,6 +17,7 @@ Public MustInherit Class FormsTest
     Private Sub answerer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles answerer.Tick
         For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType.Name = "MessageBoxForm").ToList
             messages.Add(box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
+            Console.WriteLine(messages.Last)
             box.Close()
         Next
     End Sub
@@ -51,7 +52,7 @@ Public MustInherit Class FormsTest
     End Sub
 
     'Starts a server of this machine and waits until it takes connections on port
-    Protected Sub StartServer(ByVal fileName As String, ByVal arguments As String, ByVal port As Integer)
+    Protected Function StartServer(ByVal fileName As String, ByVal arguments As String, ByVal port As Integer) As Process
         servers.Add(Process.Start(New ProcessStartInfo(fileName, arguments) With {.UseShellExecute = False}))
         WaitFor(Function()
                     Try
@@ -62,7 +63,8 @@ Public MustInherit Class FormsTest
                         Return False
                     End Try
                 End Function)
-    End Sub
+        Return servers.Last
+    End Function
 
     Protected Sub OpenRegistration()
         frmMain.Show()
@@ -72,7 +74,7 @@ Public MustInherit Class FormsTest
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
         answerer.Dispose()
         For Each server As Process In servers
-            server.Kill()
+            If Not server.HasExited Then server.Kill()
             server.WaitForExit()
         Next
         My.Forms.frmUserRegistration = Nothing

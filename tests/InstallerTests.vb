@@ -3,7 +3,7 @@ Public Class InstallerTests
 
     Private ReadOnly temp As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "obvevik-" & Guid.NewGuid.ToString)).FullName
     Private ReadOnly beside As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "package")
-    Private ReadOnly target As String = IO.Path.Combine(temp, "Champollion")
+    Private target As String = IO.Path.Combine(temp, "Champollion")
 
     'A package with the files that installScheme lists, the stand-in as the program
     Private Sub MakePackage(ByVal root As String, ByVal content As String)
@@ -20,10 +20,10 @@ Public Class InstallerTests
     End Sub
 
     'The installer's FTP host: Debian's pyftpdlib, anonymous and read-only
-    Private Sub StartFtpServer()
+    Private Function StartFtpServer() As Process
         MakePackage(IO.Path.Combine(temp, "ftp", "www", "package"), "ftp ")
-        StartServer("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p 21 -d " & IO.Path.Combine(temp, "ftp"), 21)
-    End Sub
+        Return StartServer("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p 21 -d " & IO.Path.Combine(temp, "ftp"), 21)
+    End Function
 
     Private Sub Install()
         frmMain.Show()
@@ -80,6 +80,44 @@ Public Class InstallerTests
         frmMain.btnInstall.PerformClick()
         Assert.True(IO.Directory.Exists(target))
         Assert.Equal(target, frmInstall.lblPath.Text)
+    End Sub
+
+    'The installer's End closes the process: this installs into folder from tests.exe started anew, and gives what it wrote
+    Private Function InstallInAProcessOfItsOwn(ByVal folder As String, ByVal whileRunning As Action) As String
+        Dim child As Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}""", GetType(TestRunner).Assembly.Location, folder)) _
+            With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim output As Threading.Tasks.Task(Of String) = child.StandardOutput.ReadToEndAsync()
+        whileRunning()
+        WaitFor(Function() child.HasExited)
+        Return output.Result
+    End Function
+
+    'What tests.exe runs when started by InstallInAProcessOfItsOwn
+    Public Sub InstallInto(ByVal folder As String)
+        IO.Directory.Delete(temp)
+        target = folder
+        Install()
+    End Sub
+
+    <Fact>
+    Public Sub FailedDownloadEndsTheInstall()
+        Dim package As String = IO.Path.Combine(temp, "ftp", "www", "package")
+        Dim server As Process = StartFtpServer()
+
+        'A file missing on the server
+        IO.File.Delete(IO.Path.Combine(package, "Resources", "FR-0000.pdf"))
+        Assert.Contains("Erreur pendant l'installation:" & vbCrLf & "The remote server returned an error: (550)", InstallInAProcessOfItsOwn(target, Sub() Return))
+
+        'The connection lost while a file comes: the part received is not kept as the file
+        Using big As IO.FileStream = IO.File.Create(IO.Path.Combine(package, "Resources", "EN-0000.pdf"))
+            big.SetLength(200000000)
+        End Using
+        Dim output As String = InstallInAProcessOfItsOwn(target & "2", Sub()
+                                                                           WaitFor(Function() IO.File.Exists(IO.Path.Combine(target & "2", "Resources", "EN-0000.pdf.tmp")))
+                                                                           server.Kill()
+                                                                       End Sub)
+        Assert.Contains("Erreur pendant l'installation:", output)
+        Assert.False(IO.File.Exists(IO.Path.Combine(target & "2", "Resources", "EN-0000.pdf")))
     End Sub
 
     Public Overrides Sub Dispose()

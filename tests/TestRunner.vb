@@ -2,7 +2,13 @@
 'that it unloads at the end, and under Mono that unload can deadlock when it aborts a timer thread.
 Module TestRunner
 
-    Function Main() As Integer
+    Function Main(ByVal args() As String) As Integer
+        'InstallerTests starts tests.exe anew with a folder, for an install that the installer's End may close
+        If args.Length = 1 Then
+            Call New InstallerTests().InstallInto(args(0))
+            Return 0
+        End If
+
         Dim passed, failed As Integer
         Dim finished As New Threading.ManualResetEvent(False)
         Dim runner As Runners.AssemblyRunner = Runners.AssemblyRunner.WithoutAppDomain(GetType(TestRunner).Assembly.Location)
