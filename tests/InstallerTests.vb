@@ -112,12 +112,13 @@ Public Class InstallerTests
         Using big As IO.FileStream = IO.File.Create(IO.Path.Combine(package, "Resources", "EN-0000.pdf"))
             big.SetLength(200000000)
         End Using
+        Dim received As String = IO.Path.Combine(target & "2", "Resources", "EN-0000.pdf")
         Dim output As String = InstallInAProcessOfItsOwn(target & "2", Sub()
-                                                                           WaitFor(Function() IO.File.Exists(IO.Path.Combine(target & "2", "Resources", "EN-0000.pdf.tmp")))
+                                                                           WaitFor(Function() IO.File.Exists(received & ".tmp"))
                                                                            server.Kill()
                                                                        End Sub)
         Assert.Contains("Erreur pendant l'installation:", output)
-        Assert.False(IO.File.Exists(IO.Path.Combine(target & "2", "Resources", "EN-0000.pdf")))
+        Assert.False(IO.File.Exists(received))
     End Sub
 
     Public Overrides Sub Dispose()
