@@ -20,9 +20,9 @@ Public Class frmInstall
 
 
     Private installScheme As List(Of String)
-    Public Const reg_Key_001 As String = "HKEY_CURRENT_USER"
-    Public Const reg_Key_002 As String = "Software"
-    Public Const reg_Key_003 As String = "Champollion"
+    Public Const reg_Hive As String = "HKEY_CURRENT_USER"
+    Public Const reg_Software As String = "Software"
+    Public Const reg_Product As String = "Champollion"
 
 #Region "cryptoAdds"
 
@@ -289,7 +289,7 @@ Public Class frmInstall
     End Sub
 
     Private Function SetIcon() As Boolean
-        Dim appExe As String = CStr(Registry.GetValue(reg_Key_001 & "\" & reg_Key_002 & "\" & reg_Key_003, "appPath", "*"))
+        Dim appExe As String = CStr(Registry.GetValue(reg_Hive & "\" & reg_Software & "\" & reg_Product, "appPath", "*"))
 
         If Len(appExe) < 2 Then
             Console.WriteLine("No application found")

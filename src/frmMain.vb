@@ -1,7 +1,7 @@
 Public Class frmMain
     'Length of the trial, in days
     Private Const TRIAL_DAYS As Integer = 30
-    Private Const REG_HIVE As String = frmInstall.reg_Key_001 & "\" & frmInstall.reg_Key_002 & "\" & frmInstall.reg_Key_003
+    Private Const REG_HIVE As String = frmInstall.reg_Hive & "\" & frmInstall.reg_Software & "\" & frmInstall.reg_Product
 
     Public Class LicenceInfo_V2015
         Public name As String
