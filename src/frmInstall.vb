@@ -165,65 +165,65 @@ Public Class frmInstall
     Private Sub btnInstall_Click(sender As Object, e As EventArgs) Handles btnInstall.Click
         installSuccess = False
         Dim sourcePath As String
-        Dim displayPath As String = ""
-        Dim destinationPath As String
-        Dim displayDestination As String
-        Dim DirectCopy As Boolean
+        Dim installPath As String = ""
+        Dim sourceFolder As String
+        Dim destinationFolder As String
+        Dim downloadNeeded As Boolean
         If Me.lblPath.Text.EndsWith("\") Then Me.lblPath.Text = Me.lblPath.Text.Substring(0, Me.lblPath.Text.Length - 1)
 
         Me.btnInstall.Enabled = False
         Me.btnPathChange.Enabled = False
 
         sourcePath = Path.Combine(My.Application.Info.DirectoryPath, "package")
-        destinationPath = sourcePath
+        sourceFolder = sourcePath
         Dim pathDir As System.IO.DirectoryInfo = New DirectoryInfo(sourcePath)
         If pathDir.Exists Then
-            DirectCopy = False
+            downloadNeeded = False
             For Each filename In installScheme
                 If filename.StartsWith("<") Then
-                    destinationPath = sourcePath & "\" & filename.Substring(1, filename.Length - 2)
+                    sourceFolder = sourcePath & "\" & filename.Substring(1, filename.Length - 2)
                 Else
-                    If Not File.Exists(destinationPath & "\" & filename) Then
-                        DirectCopy = True
+                    If Not File.Exists(sourceFolder & "\" & filename) Then
+                        downloadNeeded = True
                         Exit For
                     End If
                 End If
             Next
 
-            If DirectCopy = False Then
-                displayPath = Me.lblPath.Text
-                displayDestination = displayPath
-                destinationPath = sourcePath
+            If downloadNeeded = False Then
+                installPath = Me.lblPath.Text
+                destinationFolder = installPath
+                sourceFolder = sourcePath
                 For Each filename In installScheme
                     If filename.StartsWith("<") Then
-                        destinationPath = sourcePath & "\" & filename.Substring(1, filename.Length - 2)
-                        displayDestination = displayPath & "\" & filename.Substring(1, filename.Length - 2)
+                        sourceFolder = sourcePath & "\" & filename.Substring(1, filename.Length - 2)
+                        destinationFolder = installPath & "\" & filename.Substring(1, filename.Length - 2)
                     Else
                         Try
-                            AssumePathExists(displayDestination)
-                            File.Copy(destinationPath & "\" & filename, displayDestination & "\" & filename, True)
+                            AssumePathExists(destinationFolder)
+                            File.Copy(sourceFolder & "\" & filename, destinationFolder & "\" & filename, True)
                         Catch ex As Exception
                             MsgBox("Erreur lors de l'installation: " & vbCrLf & ex.Message & vbCrLf _
-                                   & "Fichier: " & displayDestination & "\" & filename & vbCrLf _
+                                   & "Fichier: " & destinationFolder & "\" & filename & vbCrLf _
                                    & "L'installation va reprendre avec une autre méthode.", MsgBoxStyle.Critical, "Champollion 2.0 - Erreur")
-                            DirectCopy = True
+                            downloadNeeded = True
                             Exit For
                         End Try
 
                     End If
 
                     If filename = "GUID" Then
-                        File.ReadAllText(displayPath & "\" & filename)
+                        File.ReadAllText(installPath & "\" & filename)
                     End If
 
                 Next
                 installSuccess = True
             End If
         Else
-            DirectCopy = True
+            downloadNeeded = True
         End If
 
-        If DirectCopy Then
+        If downloadNeeded Then
 
 #Region "FTP download"
             Me.lblDownloadStatus.Text = "Téléchargement en cours..."
@@ -234,19 +234,19 @@ Public Class frmInstall
             Me.lblDownloadStatus.Visible = True
             Me.tmrDownload.Enabled = True
             sourcePath = "ftp://ftp.installer-host.example/www/package"
-            displayPath = Me.lblPath.Text
-            displayDestination = displayPath
-            destinationPath = sourcePath
+            installPath = Me.lblPath.Text
+            destinationFolder = installPath
+            sourceFolder = sourcePath
             Dim filesCounter As Integer = 0
             For Each filename In installScheme
                 Me.pgbFilesCount.Value = 100 * filesCounter / installScheme.Count
                 If filename.StartsWith("<") Then
-                    destinationPath = sourcePath & "\" & filename.Substring(1, filename.Length - 2)
-                    displayDestination = displayPath & "\" & filename.Substring(1, filename.Length - 2)
+                    sourceFolder = sourcePath & "\" & filename.Substring(1, filename.Length - 2)
+                    destinationFolder = installPath & "\" & filename.Substring(1, filename.Length - 2)
                 Else
                     Try
-                        AssumePathExists(displayDestination)
-                        Dim download As FtpDownloadStatus = FtpDownload(destinationPath & "/" & filename, displayDestination & "\" & filename)
+                        AssumePathExists(destinationFolder)
+                        Dim download As FtpDownloadStatus = FtpDownload(sourceFolder & "/" & filename, destinationFolder & "\" & filename)
                         If download.status = FtpStatusCode.NeedLoginAccount Then Throw New WebException(download.messages.Last)
                     Catch ex As Exception
                         MsgBox("Erreur pendant l'installation:" & vbCrLf & ex.Message & vbCrLf _
@@ -257,7 +257,7 @@ Public Class frmInstall
                 End If
 
                 If filename = "GUID" Then
-                    File.ReadAllText(displayPath & "\" & filename)
+                    File.ReadAllText(installPath & "\" & filename)
                 End If
                 filesCounter += 1
 
@@ -278,7 +278,7 @@ Public Class frmInstall
 
             Me.Hide()
             My.Application.DoEvents()
-            Process.Start(displayPath & "\Champollion 2.0.exe")
+            Process.Start(installPath & "\Champollion 2.0.exe")
             While Not SetIcon()
                 My.Application.DoEvents()
             End While
