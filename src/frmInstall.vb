@@ -47,9 +47,7 @@ Public Class frmInstall
 #Region "Court-circuit actuel"
 
     Public Function StringDecode(ByVal codedString As String, ByRef key1() As Byte, ByRef key2() As Byte) As String
-        Dim te() As Byte = FromBase32String(codedString)
-        Dim feff As String = DecryptStringFromBytes(te, key1, key2)
-        Return feff
+        Return DecryptStringFromBytes(FromBase32String(codedString), key1, key2)
     End Function
 
 #End Region
@@ -91,7 +89,7 @@ Public Class frmInstall
     Public Function DecryptStringFromBytes(ByVal cipherText() As Byte, ByVal Key() As Byte, ByVal IV() As Byte) As String
 
         Try
-            Dim feff As String = Nothing
+            Dim plainText As String = Nothing
             Using rijAlg As Rijndael = Rijndael.Create()
                 rijAlg.Key = Key
                 rijAlg.IV = IV
@@ -101,13 +99,13 @@ Public Class frmInstall
                 Using msDecrypt As New MemoryStream(cipherText)
                     Using csDecrypt As New CryptoStream(msDecrypt, decryptor, CryptoStreamMode.Read)
                         Using srDecrypt As New StreamReader(csDecrypt)
-                            feff = srDecrypt.ReadToEnd()
+                            plainText = srDecrypt.ReadToEnd()
                         End Using
                     End Using
                 End Using
 
             End Using
-            Return feff
+            Return plainText
         Catch
             Return ""
         End Try
@@ -298,8 +296,7 @@ Public Class frmInstall
         appExe = appExe & "\Champollion 2.0.exe"
 
         Dim WshShell As IWshRuntimeLibrary.WshShell = New IWshRuntimeLibrary.WshShell
-        Dim ShellInfo0 As Object = "Desktop"
-        Dim ShortPath As String = CStr(WshShell.SpecialFolders.Item(ShellInfo0)) & "\Champollion 2.0.lnk"
+        Dim ShortPath As String = CStr(WshShell.SpecialFolders.Item("Desktop")) & "\Champollion 2.0.lnk"
         Dim theShortcut As IWshRuntimeLibrary.IWshShortcut = WshShell.CreateShortcut(ShortPath)
         theShortcut.Description = "Champollion 2.0"
         theShortcut.TargetPath = appExe
@@ -326,7 +323,7 @@ Public Class frmInstall
             Try
                 totalLength = ftpResponse.ContentLength
                 If totalLength < 0 Then
-                    Dim ftpDescription As String = ftpResponse.StatusDescription.ToString
+                    Dim ftpDescription As String = ftpResponse.StatusDescription
                     ftpDescription = ftpDescription.Split(vbCrLf)(1).Split(" ")(1)
 
                     totalLength = -1
@@ -356,7 +353,7 @@ Public Class frmInstall
                     If Not doNotNotify Then
                         If totalLength > 0 Then
                             'Report proportion of totalLength downloaded
-                            downloadPercent = 100L * totalBytes / (totalLength + (1023))
+                            downloadPercent = 100L * totalBytes / (totalLength + 1023)
                             downLoadStatus = String.Format(destFile & vbCrLf _
                                                            & "{0:### ##0} ko téléchargés sur {1:### ##0} - {2}% effectués", totalBytes >> 10, totalLength >> 10, downloadPercent)
                             downloadMustRefresh = True
