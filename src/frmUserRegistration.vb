@@ -468,12 +468,10 @@ Public Class frmUserRegistration
     Private Function CommentsEncapsulate(ByRef thisEditor As TextBox) As String
         Dim sbi As Integer
         Dim sbuf As String
-        Dim icount As String
 
         sbuf = ""
         For sbi = 0 To UBound(thisEditor.Lines)
-            icount = Format(sbi, "0")
-            sbuf = sbuf & "userComments_" & icount & "=" & thisEditor.Lines(sbi) & vbCrLf
+            sbuf = sbuf & "userComments_" & Format(sbi, "0") & "=" & thisEditor.Lines(sbi) & vbCrLf
         Next
         Return sbuf
     End Function
@@ -524,7 +522,7 @@ Public Class frmUserRegistration
     'Tests if email address is in a valid format
     Private Function IsEmailIdValid(ByVal email As String) As Boolean
         Try
-            Dim tin = New System.Net.Mail.MailAddress(email)
+            Dim address = New System.Net.Mail.MailAddress(email)
             Return True
 
         Catch ex As Exception
