@@ -490,8 +490,8 @@ Public Class frmUserRegistration
 
             message.From = New System.Net.Mail.MailAddress(thisMail.mailfromEmailAddress)
 
-            For Each sMail As String In thisMail.mailRecipients
-                message.To.Add(sMail)
+            For Each recipient As String In thisMail.mailRecipients
+                message.To.Add(recipient)
             Next
 
             message.Subject = thisMail.mailSubject
