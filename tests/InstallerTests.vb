@@ -4,6 +4,7 @@ Public Class InstallerTests
     Private ReadOnly temp As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "obvevik-" & Guid.NewGuid.ToString)).FullName
     Private ReadOnly beside As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "package")
     Private target As String = IO.Path.Combine(temp, "Champollion")
+    Private ReadOnly ftpPackage As String = IO.Path.Combine(temp, "ftp", "www", "package")
 
     'A package with the files that installScheme lists, the stand-in as the program
     Private Sub MakePackage(ByVal root As String, ByVal content As String)
@@ -21,7 +22,7 @@ Public Class InstallerTests
 
     'The installer's FTP host: Debian's pyftpdlib, anonymous and read-only
     Private Function StartFtpServer() As Process
-        MakePackage(IO.Path.Combine(temp, "ftp", "www", "package"), "ftp ")
+        MakePackage(ftpPackage, "ftp ")
         Return StartServer("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p 21 -d " & IO.Path.Combine(temp, "ftp"), 21)
     End Function
 
@@ -55,7 +56,7 @@ Public Class InstallerTests
     Public Sub DownloadsThePackageByFtp()
         StartFtpServer()
         Install()
-        AssertInstalled(IO.Path.Combine(temp, "ftp", "www", "package"))
+        AssertInstalled(ftpPackage)
         Assert.False(frmInstall.pgbDownLoadFile.Visible Or frmInstall.pgbFilesCount.Visible Or frmInstall.lblDownloadStatus.Visible)
     End Sub
 
@@ -65,7 +66,7 @@ Public Class InstallerTests
         IO.File.Delete(IO.Path.Combine(beside, "Resources", "FR-0000.pdf"))
         StartFtpServer()
         Install()
-        AssertInstalled(IO.Path.Combine(temp, "ftp", "www", "package"))
+        AssertInstalled(ftpPackage)
     End Sub
 
     <Fact>
@@ -101,15 +102,14 @@ Public Class InstallerTests
 
     <Fact>
     Public Sub FailedDownloadEndsTheInstall()
-        Dim package As String = IO.Path.Combine(temp, "ftp", "www", "package")
         Dim server As Process = StartFtpServer()
 
         'A file missing on the server
-        IO.File.Delete(IO.Path.Combine(package, "Resources", "FR-0000.pdf"))
+        IO.File.Delete(IO.Path.Combine(ftpPackage, "Resources", "FR-0000.pdf"))
         Assert.Contains("Erreur pendant l'installation:" & vbCrLf & "The remote server returned an error: (550)", InstallInAProcessOfItsOwn(target, Sub() Return))
 
         'The connection lost while a file comes: the part received is not kept as the file
-        Using big As IO.FileStream = IO.File.Create(IO.Path.Combine(package, "Resources", "EN-0000.pdf"))
+        Using big As IO.FileStream = IO.File.Create(IO.Path.Combine(ftpPackage, "Resources", "EN-0000.pdf"))
             big.SetLength(200000000)
         End Using
         Dim received As String = IO.Path.Combine(target & "2", "Resources", "EN-0000.pdf")
